@@ -25,7 +25,6 @@ Partial Class Form1
         Me.ClientSize = New System.Drawing.Size(292, 266)
         Me.Name = "Form1"
         Me.Text = "Form1"
-        Me.WindowState = System.Windows.Forms.FormWindowState.Minimized
 
     End Sub
 
