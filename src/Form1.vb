@@ -43,6 +43,18 @@ Public Class Form1
         End If
     End Function
 
+    ''' <summary>
+    ''' Converts the id text with CInt. Returns 0, which means no id, where CInt throws.
+    ''' </summary>
+    Function GetId(ByVal text As String) As Integer
+        GetId = 0
+        Try
+            GetId = CInt(text)
+        Catch ex As InvalidCastException
+        Catch ex As OverflowException
+        End Try
+    End Function
+
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim item As ehiProxy.IRecordingScheduleItem
         If Command() <> "" Then
@@ -57,9 +69,9 @@ Public Class Form1
                 If vParams(0).ToUpper = "HDTV" Then
                     If vParams.Length > 1 Then
                         If vParams(1).Length > 0 Then
-                            ' CInt throws on non-numeric or out-of-range text, and Load does not
-                            ' catch it. Fractions are rounded, so "12.5" becomes 12.
-                            Dim id As Integer = CInt(vParams(1))
+                            ' GetId gives 0 for non-numeric or out-of-range text. Fractions are
+                            ' rounded, so "12.5" becomes 12.
+                            Dim id As Integer = GetId(vParams(1))
                             ' An id of 0 is treated as no id, so no lookup is made.
                             If id <> 0 Then
                                 item = GetItem(id)
@@ -75,7 +87,7 @@ Public Class Form1
                 ElseIf vParams(0).ToUpper = "-HDTV" Then
                     If vParams.Length > 1 Then
                         If vParams(1).Length > 0 Then
-                            Dim id As Integer = CInt(vParams(1))
+                            Dim id As Integer = GetId(vParams(1))
                             If id <> 0 Then
                                 item = GetItem(id)
                                 If Not item Is Nothing Then
@@ -88,7 +100,7 @@ Public Class Form1
                 ElseIf vParams(0).ToUpper = "ATSC" Then
                     If vParams.Length > 1 Then
                         If vParams(1).Length > 0 Then
-                            Dim id As Integer = CInt(vParams(1))
+                            Dim id As Integer = GetId(vParams(1))
                             If id <> 0 Then
                                 item = GetItem(id)
                                 If Not item Is Nothing Then
@@ -101,7 +113,7 @@ Public Class Form1
                 ElseIf vParams(0).ToUpper = "-ATSC" Then
                     If vParams.Length > 1 Then
                         If vParams(1).Length > 0 Then
-                            Dim id As Integer = CInt(vParams(1))
+                            Dim id As Integer = GetId(vParams(1))
                             If id <> 0 Then
                                 item = GetItem(id)
                                 If Not item Is Nothing Then
@@ -114,7 +126,7 @@ Public Class Form1
                 ElseIf vParams(0).ToUpper = "DTV" Then
                     If vParams.Length > 1 Then
                         If vParams(1).Length > 0 Then
-                            Dim id As Integer = CInt(vParams(1))
+                            Dim id As Integer = GetId(vParams(1))
                             If id <> 0 Then
                                 item = GetItem(id)
                                 If Not item Is Nothing Then
@@ -127,7 +139,7 @@ Public Class Form1
                 ElseIf vParams(0).ToUpper = "-DTV" Then
                     If vParams.Length > 1 Then
                         If vParams(1).Length > 0 Then
-                            Dim id As Integer = CInt(vParams(1))
+                            Dim id As Integer = GetId(vParams(1))
                             If id <> 0 Then
                                 item = GetItem(id)
                                 If Not item Is Nothing Then

@@ -13,12 +13,15 @@ Public Class Form1Tests
     End Function
 
     ' Starts hdproxy1.exe under mono, as a user does, on the schedule file and returns its exit code.
+    ' Mono writes an exception that escapes Load to the output, where Windows shows it and waits.
     Private Shared Function Run(ByVal schedulePath As String, ByVal commandLine As String) As Integer
         Dim start As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "hdproxy1.exe") & """ " & commandLine)
         start.UseShellExecute = False
+        start.RedirectStandardOutput = True
         start.EnvironmentVariables("EHIPROXY_SCHEDULE") = schedulePath
         Using program As Process = Process.Start(start)
             Assert.True(program.WaitForExit(60000))
+            Assert.Equal("", program.StandardOutput.ReadToEnd())
             Return program.ExitCode
         End Using
     End Function
@@ -47,6 +50,8 @@ Public Class Form1Tests
     <InlineData("""HDTV  42""")>
     <InlineData("HDTV 0")>
     <InlineData("HDTV 99")>
+    <InlineData("HDTV abc")>
+    <InlineData("HDTV 99999999999")>
     Public Sub OtherCommandLinesChangeNothing(ByVal commandLine As String)
         Dim path As String = WriteSchedule(False)
         Dim before As String = File.ReadAllText(path)
