@@ -60,7 +60,7 @@ Public Class Form1
         If Command() <> "" Then
             ' Splits on single spaces only: "HDTV 42" gives {"HDTV","42"}, but "HDTV  42" gives
             ' {"HDTV","","42"}, and the empty second entry means nothing is changed.
-            Dim vParams() As String = Command.Split(New [Char]() {CChar(" ")})
+            Dim vParams() As String = Command.Split(New Char() {" "c})
             ' Split always returns at least one element, so vParams(0) exists even though And
             ' evaluates both sides.
             If vParams.Length > 0 And vParams(0).Length > 0 Then
